@@ -235,6 +235,143 @@ Partial Public Class Queries
                 fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
                 CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts), fields)
             End Sub
+
+            Private Shared Sub account_credentials()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("AccountGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("CredentialsIndex", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("DisplayName", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Username", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("AuthUsername", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Password", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), fields)
+            End Sub
+
+            Private Shared Sub autobackup()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("DataLength", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("CntTables", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("CntRows", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("CntErrors", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.fDate, Common.OleDbDate(Nothing, True), False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_autobackup), fields)
+            End Sub
+
+            Private Shared Sub contact_groups()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("ExternGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("SchemeGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Persistent", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("ReadOnly", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("Expanded", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("Designation", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.fDate, "", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_contact_groups), fields)
+            End Sub
+
+            Private Shared Sub contacts()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("ExternGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("SchemeGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("GroupGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Persistent", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("ReadOnly", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("Firstname", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Lastname", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Company", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("Position", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Email", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("WebSite", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("Street", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Zip", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("City", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Country", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("SDI", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("Phone1", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Phone2", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Phone3", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Phone4", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("Entity", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("AccountSlot", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("IsPresenceRelevant", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("Remark", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.fDate, "", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_contacts), fields)
+            End Sub
+
+            Private Shared Sub files()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("SchemeGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("FileName", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("FileSize", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("FileBytes", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.fDate, Common.OleDbDate(Nothing, True), False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_files), fields)
+            End Sub
+
+            Private Shared Sub forms()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("isActive", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("formType", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("description", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("content", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("width", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("height", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("positioning", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("Deleted", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_forms), fields)
+            End Sub
+
+            Private Shared Sub groups()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("SchemeGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("active", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("description", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("priorPoll", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("pollIndex", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("params", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("Deleted", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), fields)
+            End Sub
+
+            Private Shared Sub logs()
+                Dim fields As New ArrayList
+                fields.Add(New TableField("GUID", FieldType.fText255, "", True, False))
+                fields.Add(New TableField("schemeGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("accountGUID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqLIC", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqLCID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("LicenseKey", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("VersionID", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("WindowsUser", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("LocalIP", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqDisplayName", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqUsername", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqAuthUsername", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqPassword", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqIntUsername", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("reqIntPassword", FieldType.fText255, "", False, False))
+                fields.Add(New TableField("errorIndex", FieldType.INT, "0", False, False))
+                fields.Add(New TableField("responseParams", FieldType.fMemo, "", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.fDate, Common.OleDbDate(Nothing, True), False, False))
+                fields.Add(New TableField("Deleted", FieldType.fBool, "0", False, False))
+                fields.Add(New TableField("RoboTimeStamp", FieldType.fDate, "", False, False))
+                CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_logs), fields)
+            End Sub
         End Class
 #End Region
 

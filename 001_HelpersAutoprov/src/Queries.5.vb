@@ -188,6 +188,7 @@ Partial Public Class Queries
     End Class
 
     Private Class Common
+        Inherits HelpersBrileVia.Common
 
         ''' <summary>
         ''' Builds a "field &gt; now" filter text for the current database type, using the local
@@ -218,6 +219,7 @@ Partial Public Class Queries
     ''' DB.GetTableName would resolve differently later is not picked up.
     ''' </summary>
     Private Class dbTables
+        Inherits AutoprovConsts.dbTables
 
         Friend Shared Agents As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_agents)
         Friend Shared Schemes As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_schemes)

@@ -142,16 +142,16 @@ Public Class HTML
         Public Shared Sub DataTable_To_TableControl(ByRef table As Global.System.Web.UI.WebControls.Table, dt As DataTable)
             ' Add a header row.
             table.Rows.Add(New Global.System.Web.UI.WebControls.TableHeaderRow())
-            For Each column As Data.DataColumn In dt.Columns
+            For Each column As Global.System.Data.DataColumn In dt.Columns
                 table.Rows(0).Cells.Add(New Global.System.Web.UI.WebControls.TableHeaderCell() With {
                     .Text = column.ColumnName
                 })
             Next column
 
             ' Add the data rows.
-            For Each row As Data.DataRow In dt.Rows
+            For Each row As Global.System.Data.DataRow In dt.Rows
                 table.Rows.Add(New Global.System.Web.UI.WebControls.TableRow())
-                For Each column As Data.DataColumn In dt.Columns
+                For Each column As Global.System.Data.DataColumn In dt.Columns
                     ' Each data cell goes into the row just added, which is always the last one.
                     table.Rows(table.Rows.Count - 1).Cells.Add(New Global.System.Web.UI.WebControls.TableCell() With {
                         .Text = row(column.ColumnName)
