@@ -57,7 +57,7 @@ Public Class HardwareInfoTests
                 stream.Read(sector, 0, 512)
             End Using
             If sector(510) = &H55 AndAlso sector(511) = &HAA AndAlso sector(450) <> &HEE Then expected = BitConverter.ToUInt32(sector, 440)
-        Catch ex As UnauthorizedAccessException
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
             ' Where the disk can't be read, only a disk without partitions has a known signature: none.
             Assert.Empty(Directory.GetDirectories("/sys/block/" & disk).Where(Function(p) File.Exists(p & "/partition")))
         End Try
