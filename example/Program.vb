@@ -1,10 +1,3 @@
-Imports System.Configuration
-Imports System.IO
-Imports System.Reflection
-Imports System.Web
-Imports HelpersAutoprov
-Imports HelpersBrileVia
-
 ''' <summary>
 ''' Does the host web application's part, then calls both libraries. Run it from its folder:
 ''' that folder is the application's physical path and holds App_Data.

@@ -1,14 +1,12 @@
-Imports AutoprovLibs.v2.Structures
-
 Public Class Profiles
 
     ''' <summary>
     ''' One profile a scheme row, with the cleaned text of each params row of that scheme.
     ''' </summary>
-    Public Shared Function GetAllProfiles(dtSchemes As DataTable, dtParams As DataTable) As List(Of AutoprovProfile)
-        Dim result As New List(Of AutoprovProfile)
+    Public Shared Function GetAllProfiles(dtSchemes As DataTable, dtParams As DataTable) As List(Of AutoprovLibs.v2.Structures.AutoprovProfile)
+        Dim result As New List(Of AutoprovLibs.v2.Structures.AutoprovProfile)
         For Each scheme As DataRow In dtSchemes.Rows
-            Dim profile As New AutoprovProfile With {.SchemeGUID = scheme("GUID")}
+            Dim profile As New AutoprovLibs.v2.Structures.AutoprovProfile With {.SchemeGUID = scheme("GUID")}
             For Each param As DataRow In dtParams.Rows
                 If param("SchemeGUID").Equals(scheme("GUID")) Then profile.Params.Add(Params.GetCleanParams(Convert.ToString(param("params")), False))
             Next

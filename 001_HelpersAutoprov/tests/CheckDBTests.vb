@@ -1,8 +1,3 @@
-Imports System.IO
-Imports HelpersAutoprov
-Imports HelpersBrileVia
-Imports Xunit
-
 Public Class CheckDBTests
 
     Private Shared ReadOnly LocalTables As String() = {"agents", "accounts", "account_credentials", "app_settings", "autobackup",

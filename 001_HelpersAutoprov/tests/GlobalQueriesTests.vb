@@ -1,7 +1,3 @@
-Imports HelpersAutoprov
-Imports HelpersBrileVia
-Imports Xunit
-
 Public Class GlobalQueriesTests
 
     ''' <summary>

@@ -1,11 +1,3 @@
-Imports System.Configuration
-Imports System.IO
-Imports System.Reflection
-Imports System.Text
-Imports System.Web
-Imports HelpersBrileVia
-Imports Xunit
-
 ' The tests share one database of each type and the shared state of Queries.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,8 +1,3 @@
-Imports System.Security.Cryptography
-Imports System.Text
-Imports HelpersAutoprov
-Imports Xunit
-
 Public Class LicensingTests
 
     Private Shared Function Md5Hex(text As String) As String

@@ -1,6 +1,3 @@
-Imports HelpersBrileVia
-Imports Xunit
-
 Public Class SQL2Tests
 
     <Fact>

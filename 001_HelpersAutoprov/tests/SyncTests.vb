@@ -1,8 +1,3 @@
-Imports AutoprovLibs.v2.Structures.DB
-Imports HelpersAutoprov
-Imports HelpersBrileVia
-Imports Xunit
-
 Public Class SyncTests
 
     Private Shared ReadOnly Stamp As New Date(2026, 1, 1, 12, 0, 0)

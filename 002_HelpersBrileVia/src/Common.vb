@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Formatting helpers for the SQL that the callers build themselves.
 ''' </summary>
@@ -9,14 +7,14 @@ Public Class Common
     ''' A date as Access reads it between # marks, such as 2026-12-16 14:05:00.
     ''' </summary>
     Public Shared Function OleDbDate(value As Date, withTime As Boolean) As String
-        Return value.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), CultureInfo.InvariantCulture)
+        Return value.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
     ''' A date as MySQL reads it between quotes, such as 2026-12-16 14:05:00.
     ''' </summary>
     Public Shared Function MySqlDate(value As Date, withTime As Boolean) As String
-        Return value.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), CultureInfo.InvariantCulture)
+        Return value.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
@@ -24,7 +22,7 @@ Public Class Common
     ''' SQLite keeps dates.
     ''' </summary>
     Public Shared Function SQLiteDate(value As Date) As String
-        Return value.ToString("\'yyyy-MM-dd HH:mm:ss\'", CultureInfo.InvariantCulture)
+        Return value.ToString("\'yyyy-MM-dd HH:mm:ss\'", Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Turns query results into objects.
 ''' </summary>
@@ -11,11 +9,11 @@ Public Class Data
     ''' </summary>
     Public Shared Function DataTableToList(Of T As New)(dt As DataTable) As List(Of T)
         Dim result As New List(Of T)
-        Dim flags As BindingFlags = BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase
         For Each row As DataRow In dt.Rows
             Dim item As New T()
             For Each column As DataColumn In dt.Columns
-                Dim prop As PropertyInfo = GetType(T).GetProperty(column.ColumnName, flags)
+                Dim prop As Reflection.PropertyInfo = GetType(T).GetProperty(column.ColumnName, flags)
                 If prop Is Nothing OrElse Not prop.CanWrite OrElse row.IsNull(column) Then Continue For
                 prop.SetValue(item, Convert.ChangeType(row(column), prop.PropertyType, Globalization.CultureInfo.InvariantCulture))
             Next

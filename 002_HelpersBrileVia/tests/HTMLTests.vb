@@ -1,7 +1,3 @@
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
-Imports Xunit
-
 Public Class HTMLTests
 
     <Fact>

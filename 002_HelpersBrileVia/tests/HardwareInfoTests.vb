@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Net.NetworkInformation
-Imports Xunit
-
 ''' <summary>
 ''' HardwareInfo on the WMI stand-in, checked against what the machine reports itself.
 ''' </summary>

@@ -1,8 +1,5 @@
 ' Part of the WMI stand-in: reads this machine's hardware facts from /proc and /sys, on x86
 ' and Arm alike. Each value comes from the machine; one that can't be read is left out.
-Imports System.Globalization
-Imports System.IO
-Imports System.Net.NetworkInformation
 
 Friend Module Linux
 

@@ -1,7 +1,6 @@
 ' Stand-in for Windows' WMI (System.Management), which Mono leaves unimplemented: only the
 ' members that HardwareInfo calls. It reads the classes that HardwareInfo names from what
 ' Linux exposes in /proc and /sys; a property that can't be read there is not found, as in WMI.
-Imports System.IO
 
 Public Class PropertyData
     Public ReadOnly Property Name As String
