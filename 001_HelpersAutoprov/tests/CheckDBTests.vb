@@ -46,20 +46,25 @@ Public Class CheckDBTests
                   String.Join(",", Column("SELECT type || ' ' || ifnull(dflt_value, '') FROM pragma_table_info('ninja_agents') WHERE name IN ('Active', 'CreatedDate')")))
     End Sub
 
-    <Fact>
-    Public Sub SQLiteCheckCreatesItsTables()
-        Dim result As String() = CStr(RunIn(SQL2.dbTypes.SQLite, AddressOf CheckLocalTables)).Split("|"c)
+    ''' <summary>
+    ''' Checks the local tables on that type and compares them with its list; agentsDdl is the
+    ''' type and default of the Active and CreatedDate columns of ninja_agents.
+    ''' </summary>
+    Private Shared Sub AssertLocalTables(type As SQL2.dbTypes, agentsDdl As String)
+        Dim result As String() = CStr(RunIn(type, AddressOf CheckLocalTables)).Split("|"c)
         Assert.Equal(String.Join(",", Named(LocalTables)), result(0))
         Assert.Equal(27, result(1).Split(","c).Length)
-        Assert.Equal("BOOLEAN 0,DATETIME '0001-01-01 00:00:00'", result(2))
+        Assert.Equal(agentsDdl, result(2))
+    End Sub
+
+    <Fact>
+    Public Sub SQLiteCheckCreatesItsTables()
+        AssertLocalTables(SQL2.dbTypes.SQLite, "BOOLEAN 0,DATETIME '0001-01-01 00:00:00'")
     End Sub
 
     <Fact>
     Public Sub OleDBCheckRunsAccessDdlOnTheStandIn()
-        Dim result As String() = CStr(RunIn(SQL2.dbTypes.OleDB, AddressOf CheckLocalTables)).Split("|"c)
-        Assert.Equal(String.Join(",", Named(LocalTables)), result(0))
-        Assert.Equal(27, result(1).Split(","c).Length)
-        Assert.Equal("BIT 0,DATETIME '0001-01-01 00:00:00'", result(2))
+        AssertLocalTables(SQL2.dbTypes.OleDB, "BIT 0,DATETIME '0001-01-01 00:00:00'")
     End Sub
 
     Private Shared ReadOnly BaseConfiguration As String = AppPath & "App_Data/base_configuration.bin"
