@@ -98,7 +98,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("description", FieldType.tNVARCHAR, "active", False, "", False, False))
                 fields.Add(New TableField("priorPoll", FieldType.tBoolean, "description", False, "", False, False))
                 fields.Add(New TableField("pollIndex", FieldType.tTINYINT, "priorPoll", False, "", False, False))
-                fields.Add(New TableField("params", FieldType.tText, "pollForceMessage", False, "", False, False))
+                fields.Add(New TableField("params", FieldType.tText, "pollIndex", False, "", False, False))
                 fields.Add(New TableField("Deleted", FieldType.tBoolean, "params", False, "", False, False))
                 fields.Add(New TableField("RoboTimeStamp", FieldType.tTimeStamp, "Deleted", True, "", False, False))
 

@@ -40,7 +40,7 @@ Partial Public Class Queries
                 Dim fields As New ArrayList
                 fields.Add(New TableField("GUID", FieldType.String, "", False, "", True, False))
                 fields.Add(New TableField("LicenseCodeGUID", FieldType.String, "GUID", False, "", False, False))
-                fields.Add(New TableField("Params", FieldType.LongText, "IsActive", False, "", False, False))
+                fields.Add(New TableField("Params", FieldType.LongText, "LicenseCodeGUID", False, "", False, False))
                 fields.Add(New TableField("CreatedDate", FieldType.DateTime, "Params", False, "", False, False))
                 ' RoboTimeStamp passes True as the fourth argument here and in every table below.
                 ' The phone binding, log and delete tables pass False.

@@ -310,7 +310,7 @@ Partial Public Class Queries
                 fields.Add(New MySQL.TableField("active", MySQL.FieldType.bool, "GroupGUID", False, "", False, False))
                 fields.Add(New MySQL.TableField("description", MySQL.FieldType.longtext, "active", False, "", False, False))
                 fields.Add(New MySQL.TableField("pollIndex", MySQL.FieldType.int, "description", False, "", False, False))
-                fields.Add(New MySQL.TableField("intUsername", MySQL.FieldType.longtext, "AccountCredetialsGUID", False, "", False, False))
+                fields.Add(New MySQL.TableField("intUsername", MySQL.FieldType.longtext, "pollIndex", False, "", False, False))
                 fields.Add(New MySQL.TableField("intPassword", MySQL.FieldType.longtext, "intUsername", False, "", False, False))
                 fields.Add(New MySQL.TableField("pcInfo", MySQL.FieldType.text, "intPassword", False, "", False, False))
                 fields.Add(New MySQL.TableField("CostUnit", MySQL.FieldType.text, "pcInfo", False, "", False, False))
@@ -333,7 +333,7 @@ Partial Public Class Queries
                 fields.Add(New MySQL.TableField("Username", MySQL.FieldType.longtext, "DisplayName", False, "", False, False))
                 fields.Add(New MySQL.TableField("AuthUsername", MySQL.FieldType.longtext, "Username", False, "", False, False))
                 fields.Add(New MySQL.TableField("Password", MySQL.FieldType.longtext, "AuthUsername", False, "", False, False))
-                fields.Add(New MySQL.TableField("RoboTimeStamp", MySQL.FieldType.timestamp, "Deleted", False, "", False, False))
+                fields.Add(New MySQL.TableField("RoboTimeStamp", MySQL.FieldType.timestamp, "Password", False, "", False, False))
 
                 SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials), fields)
             End Sub

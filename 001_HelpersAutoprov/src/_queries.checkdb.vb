@@ -22,7 +22,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("lcid", FieldType.int2, "paramsType", False, "", False, False))
                 fields.Add(New TableField("messageType", FieldType.int0, "lcid", False, "", False, False))
                 fields.Add(New TableField("params", FieldType.text, "messageType", False, "", False, False))
-                fields.Add(New TableField("Deleted", FieldType.boolean, "messageXML", False, "", False, False))
+                fields.Add(New TableField("Deleted", FieldType.boolean, "params", False, "", False, False))
                 fields.Add(New TableField("RoboTimeStamp", FieldType.timestamp, "Deleted", True, "", False, False))
 
 
@@ -198,7 +198,7 @@ Partial Public Class Queries
                 fields.Add(New TableField("Lastname", FieldType.text, "Firstname", False, "", False, False))
                 fields.Add(New TableField("Company", FieldType.text, "Lastname", False, "", False, False))
                 fields.Add(New TableField("CustomerNumber2", FieldType.GUID, "Company", False, "", False, False))
-                fields.Add(New TableField("CreatedDate", FieldType.datetime, "Company", False, "", False, False))
+                fields.Add(New TableField("CreatedDate", FieldType.datetime, "CustomerNumber2", False, "", False, False))
                 fields.Add(New TableField("ChangedDate", FieldType.datetime, "CreatedDate", False, "", False, False))
                 ' RoboTimeStamp closes the chain here, after ChangedDate, as it does in the
                 ' params and scheme tables.

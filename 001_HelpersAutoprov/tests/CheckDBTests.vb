@@ -28,13 +28,26 @@ Public Class CheckDBTests
 
     <Fact>
     Public Sub MySqlCheckAddsMissingColumnsAfterTheColumnTheyName()
-        EmptyDatabase()
-        SQL2.ExecuteCommand("CREATE TABLE ninja_account_credentials (GUID VARCHAR(64) PRIMARY KEY, Extra TEXT)")
-        CheckDbTables(True, False)
-        ' RoboTimeStamp names Deleted, which the table lacks, so it goes at the end.
-        Assert.Equal({"GUID", "AccountGUID", "CredentialsIndex", "DisplayName", "Username", "AuthUsername", "Password", "Extra", "RoboTimeStamp"},
-                     TableColumns("ninja_account_credentials"))
+        ' Each table, with one more column at its end, lacks every other column, then every
+        ' column between those: the check puts each back after the column it names.
+        NewDatabase()
+        Dim tables As List(Of String) = Named({"accounts", "account_credentials", "groups", "params", "keys_license_codes", "keys_license_codes_params"})
+        tables.ForEach(Sub(t) SQL2.ExecuteCommand("ALTER TABLE " & t & " ADD COLUMN Extra TEXT"))
+        Dim columns As List(Of List(Of String)) = tables.Select(Function(t) TableColumns(t)).ToList()
+        For Each parity As Integer In {0, 1}
+            For i As Integer = 0 To tables.Count - 1
+                For j As Integer = 1 To columns(i).Count - 2
+                    If j Mod 2 = parity Then SQL2.ExecuteCommand("ALTER TABLE " & tables(i) & " DROP COLUMN " & columns(i)(j))
+                Next
+            Next
+            CheckDbTables(True, True)
+            For i As Integer = 0 To tables.Count - 1
+                Assert.Equal(columns(i), TableColumns(tables(i)))
+            Next
+        Next
         ' The licence codes table gets the request columns after GUID.
+        EmptyDatabase()
+        CheckDbTables(True, False)
         CheckDbTables(True, True)
         Assert.Equal({"GUID", "CustomerGUID", "ShopCustomerGUID", "ShopInvoiceGUID", "ShopArticleGUID", "CustomerNumber", "InvoiceNumber"},
                      TableColumns("ninja_keys_license_codes").Take(7))
