@@ -145,9 +145,10 @@ Partial Public Class Queries
                 Catch ex As Exception
                 End Try
                 Try
-                    ' Runs after the MODIFY and before CheckDBTable. A failure here, such as the
-                    ' column already being gone, is swallowed the same way.
-                    Dim strSqlquery As String = String.Format("ALTER TABLE {0} DROP reqID;", tbl)
+                    ' Runs after the MODIFY and before CheckDBTable, and drops an index named reqID;
+                    ' the column and its values stay. A failure here, such as there being no such
+                    ' index, is swallowed the same way.
+                    Dim strSqlquery As String = String.Format("ALTER TABLE {0} DROP INDEX reqID;", tbl)
                     SQL2.ExecuteCommand(strSqlquery)
                 Catch ex As Exception
                 End Try

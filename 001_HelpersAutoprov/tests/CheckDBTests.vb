@@ -19,11 +19,14 @@ Public Class CheckDBTests
         EmptyDatabase()
         CheckDbTables(False, False)
         Assert.Equal(Named(MySqlTables), Tables())
+        Insert("ninja_logs", "GUID", "L1", "reqID", "r1")
         CheckDbTables(False, True)
         Assert.Equal(Named(MySqlTables, RequestTables), Tables())
         CheckDbTables(True, True)
         CheckDbTables(True, True)
         Assert.Equal(Named(MySqlTables, RequestTables, LicenceTables), Tables())
+        ' The request id of a log stays through each run.
+        Assert.Equal({"r1"}, Column("SELECT reqID FROM ninja_logs"))
     End Sub
 
     <Fact>
