@@ -45,7 +45,7 @@ Partial Public Class Queries
 
             'pollreloads
             fieldList = "GUID, SchemeGUID, AccountGUID, PollActionID, PollDateLimit"
-            sqlFilter = String.Format("PollActionID>'' AND {1}", sqlScheme, Common.FieldDateLimit("PollDateLimit"))
+            sqlFilter = String.Format("SchemeGUID IN ({0}) AND PollActionID>'' AND {1}", sqlScheme, Common.FieldDateLimit("PollDateLimit"))
             Dim dtReloads As DataTable = SQL2.SELECT_FROM_TABLE(dbTables.PollReload, fieldList, "", SQL2.OrderBY.ASC, sqlFilter, 0)
 
             'pollmessages

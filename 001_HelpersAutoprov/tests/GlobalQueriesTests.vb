@@ -32,7 +32,7 @@ Public Class GlobalQueriesTests
     End Sub
 
     Private Const ExpectedPollData As String = "PollSchemes:S1" & vbLf & "PollGroups:G1" & vbLf & "PollAccounts:A1" & vbLf &
-        "PollReloads:R1,R4" & vbLf & "PollMessages:M1" & vbLf & "PollMessageEditor:E1"
+        "PollReloads:R1" & vbLf & "PollMessages:M1" & vbLf & "PollMessageEditor:E1"
 
     <Fact>
     Public Sub PollDataOnMySql()
