@@ -180,8 +180,10 @@ Partial Public Class Queries
                 fieldvals.Add(New SQL2.FieldValue("isSuperAdmin", 1))
                 fieldvals.Add(New SQL2.FieldValue("Rights", ""))
                 fieldvals.Add(New SQL2.FieldValue("Schemes", ""))
-                fieldvals.Add(New SQL2.FieldValue("LoginName", "1"))
-                fieldvals.Add(New SQL2.FieldValue("LoginPsw", "1"))
+                ' The login is the host's appSettings DefaultAgentLoginName and DefaultAgentLoginPsw,
+                ' "1" and "1" where it sets none.
+                fieldvals.Add(New SQL2.FieldValue("LoginName", If(WebConfigurationManager.AppSettings("DefaultAgentLoginName"), "1")))
+                fieldvals.Add(New SQL2.FieldValue("LoginPsw", If(WebConfigurationManager.AppSettings("DefaultAgentLoginPsw"), "1")))
                 fieldvals.Add(New SQL2.FieldValue("Salutation", 0))
                 fieldvals.Add(New SQL2.FieldValue("Firstname", "Super"))
                 fieldvals.Add(New SQL2.FieldValue("Lastname", "Admin"))

@@ -146,7 +146,7 @@ Public Class CheckDBTests
         Assert.Null(Queries.GlobalQueries.GetFirstAgentGUID())
         Queries.CheckDB.CheckDefaultAgent()
         Queries.CheckDB.CheckDefaultAgent()
-        Dim agents As DataTable = SQL2.SELECT_FROM_TABLE("ninja_agents", "IsSuperAdmin=1 AND LoginName='1'", "")
+        Dim agents As DataTable = SQL2.SELECT_FROM_TABLE("ninja_agents", "IsSuperAdmin=1 AND LoginName='admin' AND LoginPsw='admin-pw'", "")
         Assert.Equal(1, SQL2.SELECT_COUNT_FROM_TABLE("ninja_agents", ""))
         Assert.Equal(agents.Rows(0)("GUID"), Queries.GlobalQueries.GetFirstAgentGUID())
     End Sub
