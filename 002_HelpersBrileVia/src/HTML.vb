@@ -152,9 +152,10 @@ Public Class HTML
             For Each row As Global.System.Data.DataRow In dt.Rows
                 table.Rows.Add(New Global.System.Web.UI.WebControls.TableRow())
                 For Each column As Global.System.Data.DataColumn In dt.Columns
-                    ' Each data cell goes into the row just added, which is always the last one.
+                    ' Each data cell goes into the row just added, which is always the last one. A
+                    ' null value leaves the cell empty.
                     table.Rows(table.Rows.Count - 1).Cells.Add(New Global.System.Web.UI.WebControls.TableCell() With {
-                        .Text = row(column.ColumnName)
+                        .Text = If(IsDBNull(row(column.ColumnName)), "", row(column.ColumnName))
                     })
                 Next column
             Next row

@@ -50,10 +50,11 @@ Public Class HTMLTests
         dt.Columns.Add("Count", GetType(Integer))
         dt.Rows.Add("a", 1)
         dt.Rows.Add("b", 2)
+        dt.Rows.Add("c", DBNull.Value)
         Dim table As New Table()
         HTML.Table.DataTable_To_TableControl(table, dt)
         Assert.IsType(Of TableHeaderRow)(table.Rows(0))
-        Assert.Equal({"Name|Count", "a|1", "b|2"}, table.Rows.Cast(Of TableRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of TableCell)().Select(Function(c) c.Text))))
+        Assert.Equal({"Name|Count", "a|1", "b|2", "c|"}, table.Rows.Cast(Of TableRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of TableCell)().Select(Function(c) c.Text))))
     End Sub
 
 End Class
