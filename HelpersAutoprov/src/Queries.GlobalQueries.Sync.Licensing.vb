@@ -116,7 +116,7 @@ Partial Public Class Queries
                 ' The LIKE only narrows the rows; the salt itself is read from the cleaned params,
                 ' so a match on the text alone can still give an empty salt.
                 Dim cleanParams As String = Params.GetCleanParams(row("params"), False)
-                Dim salt As String = Params.GetParamValue(cleanParams, String.Format("\WebApp\ParamSalt", 0), Params.paramsListDelimiter.ParamsSeparator)
+                Dim salt As String = Params.GetParamValue(cleanParams, "\WebApp\ParamSalt", Params.paramsListDelimiter.ParamsSeparator)
                 If salt > "" Then salts.Add(New AutoprovLibs.v2.Structures.BrandParamSalt(row("GUID"), salt))
             Next
             Return salts
@@ -180,7 +180,7 @@ Partial Public Class Queries
 
                 ' Without intern requests the customer and shop GUID columns are left out of the
                 ' field list entirely rather than written as empty.
-                If licensingUseInternRequest = True Then
+                If licensingUseInternRequest Then
                     fieldValues.Add(New SQL2.FieldValue("CustomerGUID", licenseCode.CustomerGUID))
                     fieldValues.Add(New SQL2.FieldValue("ShopCustomerGUID", licenseCode.ShopCustomerGUID))
                     fieldValues.Add(New SQL2.FieldValue("ShopInvoiceGUID", licenseCode.ShopInvoiceGUID))

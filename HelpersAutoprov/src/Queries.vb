@@ -73,7 +73,7 @@ Partial Public Class Queries
                              AutoprovConsts.dbTables.ninja_messages}
                 cntAllProvTables += SQL2.SELECT_COUNT_FROM_TABLE(DB.GetTableName(tbl), "")
             Next
-            If cntAllProvTables = 0 AndAlso True Then
+            If cntAllProvTables = 0 Then
                 ' Needs a live request: HttpContext.Current is Nothing outside one.
                 ' PhysicalApplicationPath ends in a backslash, so "C:\site\" gives
                 ' "C:\site\App_Data\base_configuration.bin".
@@ -95,8 +95,8 @@ Partial Public Class Queries
         ''' </summary>
         Private Shared Function UpdateAccountCredentials() As Boolean
             Dim rval As Boolean = False
-            Dim tblname_accounts As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
-            Dim tblname_account_credentials As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials))
+            Dim tblname_accounts As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+            Dim tblname_account_credentials As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
             ' Both tables are read whole into memory; the lookup below runs against this snapshot,
             ' not the database.
@@ -273,7 +273,7 @@ Partial Public Class Queries
                 Dim fields As New ArrayList
 
                 ' This table has no GUID; SettingType comes first and carries the default "0".
-                fields.Add(New MySQL.TableField("SettingType", MySQL.FieldType.tinyint, "", False, CStr(0), True, False))
+                fields.Add(New MySQL.TableField("SettingType", MySQL.FieldType.tinyint, "", False, "0", True, False))
                 fields.Add(New MySQL.TableField("SettingName", MySQL.FieldType.varchar, "SettingType", False, "", False, False))
                 fields.Add(New MySQL.TableField("SettingValue", MySQL.FieldType.text, "SettingName", False, "", False, False))
                 fields.Add(New MySQL.TableField("SettingData", MySQL.FieldType.longblob, "SettingValue", True, "", False, False))
