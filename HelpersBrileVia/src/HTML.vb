@@ -78,8 +78,7 @@ Public Class HTML
         Else
             tr = tbl.Rows(tbl.Rows.Count - 1)
         End If
-        Dim td As Global.System.Web.UI.WebControls.TableCell
-        td = New Global.System.Web.UI.WebControls.TableCell
+        Dim td As New Global.System.Web.UI.WebControls.TableCell
         tr.Cells.Add(td)
         td.Text = text
         ' A colspan of 1 or less leaves ColumnSpan unset.
@@ -97,8 +96,8 @@ Public Class HTML
     ''' </summary>
     Public Shared Function RenderControl(ctrl As Global.System.Web.UI.Control) As String
         Dim sw As IO.StringWriter = New IO.StringWriter()
-        Dim website As System.Web.UI.HtmlTextWriter = New System.Web.UI.HtmlTextWriter(sw)
-        ctrl.RenderControl(website)
+        Dim writer As System.Web.UI.HtmlTextWriter = New System.Web.UI.HtmlTextWriter(sw)
+        ctrl.RenderControl(writer)
         Return sw.ToString()
     End Function
 
@@ -121,17 +120,13 @@ Public Class HTML
         ' A click handler also gets a pointer cursor so the image looks clickable.
         If onClick > "" Then onClick = String.Format(" onclick=""{0}"" style=""cursor:pointer""", onClick)
         If moreAttributes > "" Then moreAttributes = " " & moreAttributes
-        Dim ar() As String = New String() {src, alt, onClick, moreAttributes}
-        Dim result As String = String.Format("<img src=""{0}"" alt=""{1}"" title=""{1}"" border=""0""{2}{3} />", ar)
-        Return result
+        Return String.Format("<img src=""{0}"" alt=""{1}"" title=""{1}"" border=""0""{2}{3} />", src, alt, onClick, moreAttributes)
     End Function
 
     Public Shared Function LinkTag(href As String, innerHTML As String, onClick As String, target As LinkTarget) As String
         Dim trg As String = "_" & [Enum].GetName(GetType(LinkTarget), target)
         If onClick > "" Then onClick = String.Format(" onclick=""{0}""", onClick)
-        Dim ar() As String = New String() {href, trg, onClick, innerHTML}
-        Dim result As String = String.Format("<a href=""{0}"" target=""{1}""{2}>{3}</a>", ar)
-        Return result
+        Return String.Format("<a href=""{0}"" target=""{1}""{2}>{3}</a>", href, trg, onClick, innerHTML)
     End Function
 
     Public Class [Table]
