@@ -14,18 +14,18 @@ Public Class HardwareInfo
         ' example "0: Name: Intel(R) Core(TM)..." for the first processor.
         Dim SB As New Global.System.Text.StringBuilder
         Dim mc As Global.System.Management.ManagementClass
-        Dim enOrig As Global.System.Type = Nothing
-        ' Only these four classes have a property list. Any other value leaves enOrig Nothing, so
-        ' callers must pass one of them.
+        Dim propertiesType As Global.System.Type = Nothing
+        ' Only these four classes have a property list. Any other value leaves propertiesType
+        ' Nothing, so callers must pass one of them.
         Select Case className
             Case ManagmentClassName.Win32_DiskDrive
-                enOrig = GetType(Properties_DiskDrive)
+                propertiesType = GetType(Properties_DiskDrive)
             Case ManagmentClassName.Win32_MotherboardDevice
-                enOrig = GetType(Properties_Motherboard)
+                propertiesType = GetType(Properties_Motherboard)
             Case ManagmentClassName.Win32_NetworkAdapterConfiguration
-                enOrig = GetType(Properties_NetworkAdapter)
+                propertiesType = GetType(Properties_NetworkAdapter)
             Case ManagmentClassName.Win32_Processor
-                enOrig = GetType(Properties_Processor)
+                propertiesType = GetType(Properties_Processor)
         End Select
         ' The WMI class is chosen by the enum member's name, so ManagmentClassName members must
         ' spell WMI class names exactly.
@@ -36,8 +36,7 @@ Public Class HardwareInfo
             no += 1
             ' Enum member names are used as WMI property names, so they must match the class's
             ' properties exactly.
-            Dim en() As String = [Enum].GetNames(enOrig)
-            For Each propertyName As String In en
+            For Each propertyName As String In [Enum].GetNames(propertiesType)
                 Dim ar() As String
                 ' A property that is missing on this class, or whose value cannot be turned into
                 ' text, is skipped without a line.
@@ -89,8 +88,8 @@ Public Class HardwareInfo
         End Function
 
         Public Shared Function Get_HDD_ID(Optional volumeLetter As Char = "c") As UInt32
-            ' get first disk drive's signure
-            Return GetFirtDiskDriveSignature()
+            ' get first disk drive's signature
+            Return GetFirstDiskDriveSignature()
         End Function
 
         ''' <summary>
@@ -121,7 +120,7 @@ Public Class HardwareInfo
         ''' Returns the Signature of the first disk drive instance, converted to UInt32, or 0 when
         ''' there is no disk drive.
         ''' </summary>
-        Private Shared Function GetFirtDiskDriveSignature() As UInt32
+        Private Shared Function GetFirstDiskDriveSignature() As UInt32
             Dim mcName As String = [Enum].GetName(GetType(ManagmentClassName), ManagmentClassName.Win32_DiskDrive)
             Dim propertyname As String = [Enum].GetName(GetType(Properties_DiskDrive), Properties_DiskDrive.Signature)
             Dim mc As New Global.System.Management.ManagementClass(mcName)
